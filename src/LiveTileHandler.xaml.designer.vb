@@ -1,0 +1,30 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Public Class LiveTileHandler
+    Inherits Microsoft.Phone.Controls.PhoneApplicationPage
+    
+    '''<summary>
+    '''LayoutRoot Grid.
+    '''</summary>
+    Friend WithEvents LayoutRoot As Global.System.Windows.Controls.Grid
+    
+    '''<summary>
+    '''TileListBox ListBox.
+    '''</summary>
+    Friend WithEvents TileListBox As Global.System.Windows.Controls.ListBox
+    
+    Private _contentLoaded As Boolean
+    
+    '''<summary>
+    '''InitializeComponent
+    '''</summary>
+    <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
+    Public Sub InitializeComponent()
+        If _contentLoaded Then
+            Return
+        End If
+        _contentLoaded = true
+        Global.System.Windows.Application.LoadComponent(Me, New Global.System.Uri("/PCFileDownload;component/LiveTileHandler.xaml", Global.System.UriKind.Relative))
+        Me.LayoutRoot = CType(Me.FindName("LayoutRoot"),Global.System.Windows.Controls.Grid)
+        Me.TileListBox = CType(Me.FindName("TileListBox"),Global.System.Windows.Controls.ListBox)
+    End Sub
+End Class
