@@ -228,6 +228,7 @@ Partial Public Class LiveTileHandler
 
     Private Sub Populate_TileView(ListOfDocsToDisplay As List(Of DocTile))
         TileListBox.Items.Clear()
+        AddHubTile()
 
         Dim DocFile As DocTile
         Dim DocType As TextBlock
@@ -313,6 +314,16 @@ Partial Public Class LiveTileHandler
         Dim webBrowserTask = New Microsoft.Phone.Tasks.WebBrowserTask()
         webBrowserTask.Uri = TargetFileUrl
         webBrowserTask.Show()
+    End Sub
+
+    ''' <summary>
+    ''' Shows the number of files just read on this page's start tile.
+    ''' </summary>
+    Private Sub UpdateThisTile()
+        Dim ThisTile As ShellTile = ShellTile.ActiveTiles.FirstOrDefault(Function(tile) tile.NavigationUri.ToString().Contains("/LiveTileHandler.xaml"))
+        If ThisTile IsNot Nothing Then
+            ThisTile.Update(New StandardTileData With {.Count = NumberOfFiles})
+        End If
     End Sub
 
     Private Sub HomeBtn_click(sender As Object, e As EventArgs)

@@ -295,6 +295,7 @@ Partial Public Class LiveTileHandler_2
 
         'Refresh the tile view
         TileListBox.Items.Clear()
+        AddHubTile()
         For i = 0 To ListOfDocsToDisplay.Count - 1
             Dim DocToDisplay As New DocTile
             DocToDisplay = ListOfDocsToDisplay.Item(i)
@@ -378,6 +379,16 @@ Partial Public Class LiveTileHandler_2
         TileListBox.Items.Clear()
         LoadFileList()
     End Sub
+    ''' <summary>
+    ''' Shows the number of files just read on this page's start tile.
+    ''' </summary>
+    Private Sub UpdateThisTile()
+        Dim ThisTile As Microsoft.Phone.Shell.ShellTile = Microsoft.Phone.Shell.ShellTile.ActiveTiles.FirstOrDefault(Function(tile) tile.NavigationUri.ToString().Contains("/LiveTileHandler_2.xaml"))
+        If ThisTile IsNot Nothing Then
+            ThisTile.Update(New Microsoft.Phone.Shell.StandardTileData With {.Count = NumberOfFiles})
+        End If
+    End Sub
+
     Private Sub Tile_Tapped(ByVal sender As Object, ByVal e As System.Windows.Input.GestureEventArgs)
 
         Dim i As Integer = TileListBox.SelectedIndex

@@ -435,6 +435,15 @@ Partial Public Class MainPage
             End If
         End If
     End Sub
+    ''' <summary>
+    ''' A large server has one tile of its own, which opens LargeServerTileHandler for the host
+    ''' saved as "HugeServer_tile". Pinning another large server replaces it.
+    ''' </summary>
+    Private Sub PinTheLargeServer(ByVal HostName As String)
+        DeleteThisTile("/LargeServerTileHandler.xaml")
+        SaveTileHost(HostName)
+        PinThisTile("/LargeServerTileHandler.xaml", HostName)
+    End Sub
     Private Sub SavePinedHost1(ByVal thisHostName As String)
         Dim env As IsolatedStorageSettings = IsolatedStorageSettings.ApplicationSettings
         If Not env.Contains("PinedHost") Then
@@ -844,7 +853,7 @@ Partial Public Class MainPage
             ApplicationBar.Buttons.Clear()
             Dim delete As New ApplicationBarIconButton(New Uri("/Images/appbar.delete.rest.png", UriKind.Relative))
             AddHandler delete.Click, AddressOf delete_Click
-            delete.Text = "刷新"
+            delete.Text = "删除"
             ApplicationBar.Buttons.Add(delete)
 
             Dim editBtn As New ApplicationBarIconButton(New Uri("/Images/appbar.edit.rest.png", UriKind.Relative))

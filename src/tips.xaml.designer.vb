@@ -36,4 +36,22 @@ Partial Public Class tips
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
     Friend WithEvents ContentPanel As Global.System.Windows.Controls.Grid
+    
+    Private _contentLoaded As Boolean
+    
+    '''<summary>
+    '''InitializeComponent
+    '''</summary>
+    <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
+    Public Sub InitializeComponent()
+        If _contentLoaded Then
+            Return
+        End If
+        _contentLoaded = true
+        Global.System.Windows.Application.LoadComponent(Me, New Global.System.Uri("/PCFileDownload;component/tips.xaml", Global.System.UriKind.Relative))
+        Me.LayoutRoot = CType(Me.FindName("LayoutRoot"),Global.System.Windows.Controls.Grid)
+        Me.TitlePanel = CType(Me.FindName("TitlePanel"),Global.System.Windows.Controls.StackPanel)
+        Me.PageTitle = CType(Me.FindName("PageTitle"),Global.System.Windows.Controls.TextBlock)
+        Me.ContentPanel = CType(Me.FindName("ContentPanel"),Global.System.Windows.Controls.Grid)
+    End Sub
 End Class
