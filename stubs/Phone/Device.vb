@@ -122,7 +122,8 @@ Namespace StandInPhone
 
         ''' <summary>
         ''' Acts out one gesture: tap X, hold X, pick TEXT, type X TEXT, tick X, untick X, swipe, button X,
-        ''' menu X, back, tile N. X is an element's number on the screen, its name or its text.
+        ''' menu X, back, tile N, and ok or
+        ''' cancel for the next message that asks. X is an element's number on the screen, its name or its text.
         ''' </summary>
         Public Shared Sub Gesture(line As String)
             Dim words As String() = line.Trim().Split({" "c}, 2)
@@ -196,6 +197,10 @@ Namespace StandInPhone
                               If Not InBackground Then GoToBackground("start screen")
                               ComeBack()
                               If tile.NavigationUri.OriginalString <> "/" Then Frame.Navigate(tile.NavigationUri)
+                          End Sub
+                Case "ok", "cancel"
+                    Answers.Enqueue(If(words(0).ToLowerInvariant() = "ok", MessageBoxResult.OK, MessageBoxResult.Cancel))
+                    act = Sub()
                           End Sub
                 Case Else
                     Throw New ArgumentException("unknown gesture " & words(0))
