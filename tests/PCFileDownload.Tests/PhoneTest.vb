@@ -53,6 +53,11 @@ Public MustInherit Class PhoneTest
         Return Screen.Split(ControlChars.Lf).FirstOrDefault(Function(l) l.Contains("""" & text & """"))
     End Function
 
+    ''' <summary>The number the screen gives the first element whose line holds the text.</summary>
+    Protected Function NumberOf(text As String) As String
+        Return Screen.Split(ControlChars.Lf).First(Function(l) l.Contains(text)).Trim().Split(" "c)(0)
+    End Function
+
     Protected Function Messages() As List(Of String)
         Return Device.Log.Where(Function(l) l.StartsWith("message: ")).ToList()
     End Function
@@ -97,6 +102,11 @@ Public MustInherit Class PhoneTest
         Act("tap 添加新的...", "type PCName " & name, "type IP_1 127", "type IP_2 0", "type IP_3 0", "type IP_4 1", "type Port " & port)
         If large Then Act("tick CheckBox1")
         Act("button add")
+    End Sub
+
+    ''' <summary>Sets the per-view limit through the settings page.</summary>
+    Protected Sub SetLimit(limit As Integer)
+        Act("menu settings", "tick ToggleSwitch1", "type LimitBox " & limit, "button save")
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
