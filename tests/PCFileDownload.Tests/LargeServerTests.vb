@@ -44,7 +44,7 @@ Public Class LargeServerTests
     Public Sub A_folder_page_without_a_listing_sends_it_back_to_the_root()
         StartNew()
         Open(Share("Empty/.keep", "a.docx"))
-        IO.File.Delete(IO.Directory.GetFiles(IO.Path.GetTempPath(), ".keep", IO.SearchOption.AllDirectories).First(Function(f) f.Contains("share-")))
+        IO.File.Delete(IO.Path.Combine(SharedFolder, "Empty/.keep"))
         Act("tap Empty")
         Assert.StartsWith("message: Empty directory", Messages().Last())
         Assert.Contains("TextBlock currentdir ""big/""", Screen)

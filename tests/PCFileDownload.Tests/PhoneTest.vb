@@ -17,6 +17,8 @@ Public MustInherit Class PhoneTest
 
     Private Shared ReadOnly PhoneData As String = MakePhoneData()
     Private ReadOnly Servers As New List(Of HfsServer)
+    ''' <summary>The folder Share made last.</summary>
+    Protected SharedFolder As String
 
     Private Shared Function MakePhoneData() As String
         Dim folder As String = Path.Combine(Path.GetTempPath(), "phone-" & Guid.NewGuid().ToString("N"))
@@ -79,13 +81,13 @@ Public MustInherit Class PhoneTest
 
     ''' <summary>Shares a new folder holding the files (each holding its own name) and gives the port.</summary>
     Protected Function Share(ParamArray files As String()) As Integer
-        Dim folder As String = Path.Combine(Path.GetTempPath(), "share-" & Guid.NewGuid().ToString("N"))
+        SharedFolder = Path.Combine(Path.GetTempPath(), "share-" & Guid.NewGuid().ToString("N"))
         For Each name In files
-            Directory.CreateDirectory(Path.GetDirectoryName(Path.Combine(folder, name)))
-            File.WriteAllText(Path.Combine(folder, name), name)
+            Directory.CreateDirectory(Path.GetDirectoryName(Path.Combine(SharedFolder, name)))
+            File.WriteAllText(Path.Combine(SharedFolder, name), name)
         Next
         Dim port As Integer = FreePort()
-        Servers.Add(New HfsServer(folder, port))
+        Servers.Add(New HfsServer(SharedFolder, port))
         Return port
     End Function
 

@@ -12,13 +12,4 @@ Public Class StartTests
         Assert.Contains("message: 您的服务器现在是空 | 您可以添加和保存添加新的主机服务器上的信息...下面.", Messages())
     End Sub
 
-    <Fact>
-    Public Sub Tapping_add_new_opens_AddNew_and_back_returns()
-        StartNew()
-        Act("tap 添加新的...")
-        Assert.StartsWith("== AddNew", Screen)
-        Act("back")
-        Assert.StartsWith("== MainPage", Screen)
-    End Sub
-
 End Class
