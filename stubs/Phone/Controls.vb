@@ -168,11 +168,6 @@ Namespace System.Windows.Controls
 
     Public Class SelectionChangedEventArgs
         Inherits RoutedEventArgs
-        Public Sub New(removedItems As IList, addedItems As IList)
-            Me.RemovedItems = removedItems : Me.AddedItems = addedItems
-        End Sub
-        Public ReadOnly Property RemovedItems As IList
-        Public ReadOnly Property AddedItems As IList
     End Class
 
     Public Delegate Sub SelectionChangedEventHandler(sender As Object, e As SelectionChangedEventArgs)
@@ -188,10 +183,8 @@ Namespace System.Windows.Controls
             End Get
             Set(value As Integer)
                 If value = Index Then Return
-                Dim removed As Object() = If(Index >= 0 And Index < Items.Count, {Items(Index)}, New Object() {})
                 Index = value
-                Dim added As Object() = If(value >= 0, {Items(value)}, New Object() {})
-                RaiseEvent SelectionChanged(Me, New SelectionChangedEventArgs(removed, added))
+                RaiseEvent SelectionChanged(Me, New SelectionChangedEventArgs())
             End Set
         End Property
         Public Property SelectedItem As Object
@@ -249,9 +242,6 @@ Namespace System.Windows.Media
 
     Public Enum Stretch
         None
-        Fill
-        Uniform
-        UniformToFill
     End Enum
 
     Public Class ImageBrush
@@ -264,9 +254,7 @@ Namespace System.Windows.Media
         Public Class BitmapImage
             Inherits ImageSource
             Public Sub New(uriSource As Uri)
-                Me.UriSource = uriSource
             End Sub
-            Public Property UriSource As Uri
         End Class
     End Namespace
 

@@ -40,7 +40,7 @@ Namespace Microsoft.Phone.Controls
         End Function
 
         Public Sub GoBack()
-            StandInPhone.Device.Post(Sub() Show(BackStack.Pop(), Nothing))
+            StandInPhone.Device.Post(Sub() Show(BackStack.Pop()))
         End Sub
 
         Private Sub Open(source As Uri)
@@ -48,7 +48,7 @@ Namespace Microsoft.Phone.Controls
             Dim pageType As Type = Application.Current.GetType().Assembly.GetTypes().FirstOrDefault(
                 Function(t) t.Name = pageName AndAlso GetType(PhoneApplicationPage).IsAssignableFrom(t))
             If pageType Is Nothing Then
-                Dim failed As New NavigationFailedEventArgs(source, New InvalidOperationException("No page at " & source.OriginalString))
+                Dim failed As New NavigationFailedEventArgs(New InvalidOperationException("No page at " & source.OriginalString))
                 RaiseEvent NavigationFailed(Me, failed)
                 If Not failed.Handled Then Throw failed.Exception
                 Return
@@ -60,13 +60,13 @@ Namespace Microsoft.Phone.Controls
                 Throw ex.InnerException
             End Try
             If TypeOf Content Is PhoneApplicationPage Then BackStack.Push(CType(Content, PhoneApplicationPage))
-            Show(page, source)
+            Show(page)
         End Sub
 
-        Private Sub Show(page As PhoneApplicationPage, source As Uri)
+        Private Sub Show(page As PhoneApplicationPage)
             page.NavigationService = New NavigationService(Me)
             Content = page
-            RaiseEvent Navigated(Me, New NavigationEventArgs(page, source))
+            RaiseEvent Navigated(Me, New NavigationEventArgs())
             page.RaiseLoaded()
         End Sub
     End Class
@@ -82,9 +82,8 @@ Namespace Microsoft.Phone.Controls
         End Property
         ''' <summary>A swipe shows the next item, and after the last the first again.</summary>
         Friend Sub Swipe()
-            Dim removed As Object = Items(Index)
             Index = (Index + 1) Mod Items.Count
-            RaiseEvent SelectionChanged(Me, New SelectionChangedEventArgs({removed}, {Items(Index)}))
+            RaiseEvent SelectionChanged(Me, New SelectionChangedEventArgs())
         End Sub
     End Class
 
@@ -138,21 +137,16 @@ Namespace Microsoft.Phone.Shell
     Public Interface IApplicationBar
         ReadOnly Property Buttons As IList
         ReadOnly Property MenuItems As IList
-        Property IsVisible As Boolean
-        Property IsMenuEnabled As Boolean
     End Interface
 
     Public Class ApplicationBar
         Implements IApplicationBar
         Public ReadOnly Property Buttons As IList = New List(Of Object) Implements IApplicationBar.Buttons
         Public ReadOnly Property MenuItems As IList = New List(Of Object) Implements IApplicationBar.MenuItems
-        Public Property IsVisible As Boolean = True Implements IApplicationBar.IsVisible
-        Public Property IsMenuEnabled As Boolean = True Implements IApplicationBar.IsMenuEnabled
     End Class
 
     Public Class ApplicationBarMenuItem
         Public Property Text As String
-        Public Property IsEnabled As Boolean = True
         Public Event Click As EventHandler
         Friend Sub RaiseClick()
             RaiseEvent Click(Me, EventArgs.Empty)

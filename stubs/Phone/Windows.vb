@@ -33,13 +33,6 @@ Namespace System.Windows
         Stretch
     End Enum
 
-    Public Enum HorizontalAlignment
-        Left
-        Center
-        Right
-        Stretch
-    End Enum
-
     Public Structure FontWeight
         Friend Name As String
         Public Overrides Function ToString() As String
@@ -54,7 +47,7 @@ Namespace System.Windows
 
     ''' <summary>Anything that can stand on a page: it knows its parent and takes taps and holds.</summary>
     Public Class UIElement
-        Public Property Parent As Object
+        Friend Parent As Object
         Public Event Tap As EventHandler(Of GestureEventArgs)
         Public Event Hold As EventHandler(Of GestureEventArgs)
         Friend Sub RaiseTap(e As GestureEventArgs)
@@ -81,7 +74,6 @@ Namespace System.Windows
         Public Property Height As Double = Double.NaN
         Public Property MaxHeight As Double = Double.PositiveInfinity
         Public Property VerticalAlignment As VerticalAlignment = VerticalAlignment.Stretch
-        Public Property HorizontalAlignment As HorizontalAlignment = HorizontalAlignment.Stretch
         Public Event Loaded As RoutedEventHandler
         Friend Sub RaiseLoaded()
             RaiseEvent Loaded(Me, New RoutedEventArgs())
@@ -179,21 +171,15 @@ End Namespace
 Namespace System.Windows.Navigation
     Public Class NavigationEventArgs
         Inherits EventArgs
-        Public Sub New(content As Object, uri As Uri)
-            Me.Content = content : Me.Uri = uri
-        End Sub
-        Public ReadOnly Property Content As Object
-        Public ReadOnly Property Uri As Uri
     End Class
 
     Public Delegate Sub NavigatedEventHandler(sender As Object, e As NavigationEventArgs)
 
     Public Class NavigationFailedEventArgs
         Inherits EventArgs
-        Public Sub New(uri As Uri, ex As Exception)
-            Me.Uri = uri : Exception = ex
+        Public Sub New(ex As Exception)
+            Exception = ex
         End Sub
-        Public ReadOnly Property Uri As Uri
         Public ReadOnly Property Exception As Exception
         Public Property Handled As Boolean
     End Class
@@ -212,11 +198,6 @@ Namespace System.Windows.Navigation
         Public Sub GoBack()
             Frame.GoBack()
         End Sub
-        Public ReadOnly Property CanGoBack As Boolean
-            Get
-                Return Frame.CanGoBack
-            End Get
-        End Property
     End Class
 End Namespace
 
@@ -226,11 +207,6 @@ Namespace System.Windows.Threading
         Private Clock As Global.System.Threading.Timer
         Public Property Interval As TimeSpan
         Public Event Tick As EventHandler
-        Public ReadOnly Property IsEnabled As Boolean
-            Get
-                Return Clock IsNot Nothing
-            End Get
-        End Property
         Public Sub Start()
             If Clock IsNot Nothing Then Return
             StandInPhone.Device.TimerStarted()

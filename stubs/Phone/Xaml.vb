@@ -98,7 +98,6 @@ Namespace System.Windows
             If type.IsEnum Then Return [Enum].Parse(type, text, True)
             If type Is GetType(Boolean) Then Return Boolean.Parse(text)
             If type Is GetType(Double) AndAlso Double.TryParse(text, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, number) Then Return number
-            If type Is GetType(Integer) Then Return Integer.Parse(text)
             If type Is GetType(Uri) Then Return New Uri(text, UriKind.RelativeOrAbsolute)
             If type Is GetType(Thickness) Then
                 Dim sides As Double() = text.Split(","c).Select(Function(s) Double.Parse(s, Globalization.CultureInfo.InvariantCulture)).ToArray()
@@ -110,7 +109,6 @@ Namespace System.Windows
                 Dim argb As UInteger = Convert.ToUInt32(text.TrimStart("#"c), 16)
                 Return New SolidColorBrush(Color.FromArgb(CByte(argb >> 24), CByte((argb >> 16) And 255), CByte((argb >> 8) And 255), CByte(argb And 255)))
             End If
-            If type Is GetType(FontWeight) Then Return GetType(FontWeights).GetProperty(text).GetValue(Nothing)
             Return Nothing
         End Function
     End Module
