@@ -128,8 +128,9 @@ Namespace StandInPhone
         Public Shared Sub Gesture(line As String)
             Dim words As String() = line.Trim().Split({" "c}, 2)
             Dim rest As String = If(words.Length > 1, words(1).Trim(), "")
+            Dim verb As String = words(0).ToLowerInvariant()
             Dim act As Action
-            Select Case words(0).ToLowerInvariant()
+            Select Case verb
                 Case "tap"
                     Dim element = Find(rest)
                     act = Sub()
@@ -151,10 +152,7 @@ Namespace StandInPhone
                     If OpenMenu Is Nothing Then Throw New ArgumentException("no context menu is open")
                     Dim item = OpenMenu.Items.OfType(Of MenuItem).FirstOrDefault(Function(m) CStr(m.Header) = rest)
                     If item Is Nothing Then Throw New ArgumentException("no menu item " & rest)
-                    act = Sub()
-                              OpenMenu = Nothing
-                              item.RaiseClick()
-                          End Sub
+                    act = AddressOf item.RaiseClick
                 Case "type"
                     Dim parts As String() = rest.Split({" "c}, 2)
                     Dim box = TryCast(Find(parts(0)), TextBox)
@@ -166,7 +164,7 @@ Namespace StandInPhone
                 Case "tick", "untick"
                     Dim box = TryCast(Find(rest), ToggleButton)
                     If box Is Nothing Then Throw New ArgumentException(rest & " cannot be ticked")
-                    Dim ticked As Boolean = words(0).ToLowerInvariant() = "tick"
+                    Dim ticked As Boolean = verb = "tick"
                     act = Sub() box.IsChecked = ticked
                 Case "swipe"
                     Dim panorama = Elements().Select(Function(p) p.Key).OfType(Of Panorama)().FirstOrDefault()
@@ -174,10 +172,10 @@ Namespace StandInPhone
                     act = AddressOf panorama.Swipe
                 Case "button", "menu"
                     Dim bar = CType(Frame.Content, PhoneApplicationPage).ApplicationBar
-                    Dim items As List(Of ApplicationBarMenuItem) = If(words(0) = "button", bar?.Buttons, bar?.MenuItems)?.Cast(Of ApplicationBarMenuItem)().ToList()
+                    Dim items As List(Of ApplicationBarMenuItem) = If(verb = "button", bar?.Buttons, bar?.MenuItems)?.Cast(Of ApplicationBarMenuItem)().ToList()
                     Dim number As Integer
                     Dim item = If(Integer.TryParse(rest, number), items?.ElementAtOrDefault(number - 1), items?.FirstOrDefault(Function(b) b.Text = rest))
-                    If item Is Nothing Then Throw New ArgumentException("no app bar " & words(0) & " " & rest)
+                    If item Is Nothing Then Throw New ArgumentException("no app bar " & verb & " " & rest)
                     act = AddressOf item.RaiseClick
                 Case "back"
                     act = Sub()
@@ -199,13 +197,14 @@ Namespace StandInPhone
                               If tile.NavigationUri.OriginalString <> "/" Then Frame.Navigate(tile.NavigationUri)
                           End Sub
                 Case "ok", "cancel"
-                    Answers.Enqueue(If(words(0).ToLowerInvariant() = "ok", MessageBoxResult.OK, MessageBoxResult.Cancel))
+                    Answers.Enqueue(If(verb = "ok", MessageBoxResult.OK, MessageBoxResult.Cancel))
                     act = Sub()
                           End Sub
                 Case Else
                     Throw New ArgumentException("unknown gesture " & words(0))
             End Select
-            OpenMenu = If(words(0).ToLowerInvariant() = "hold", Nothing, OpenMenu)
+            ' Any gesture closes an open context menu; hold may open one.
+            OpenMenu = Nothing
             Run(act)
             RunUntilIdle()
         End Sub
