@@ -74,7 +74,7 @@ Namespace StandInPhone
         End Sub
 
         ''' <summary>Runs the UI thread's work until none is queued and no request or timer is still running.</summary>
-        Public Shared Sub RunUntilIdle()
+        Private Shared Sub RunUntilIdle()
             Do
                 Dim job As Action = Nothing
                 If Work.TryTake(job, If(Pending > 0, 50, 0)) Then
