@@ -37,6 +37,8 @@ Partial Public Class tips
         AddHandler PalyVideo.Click, AddressOf PalyVideo_Click
         mystack.Children.Add(PalyVideo)
 
+        ' Loaded fires again when the user comes back from the tutorial, so the earlier copy goes.
+        ContentPanel.Children.Clear()
         ContentPanel.Children.Add(mystack)
 
         ' Each later paragraph starts with two NewLines, which leaves a blank line between the

@@ -181,6 +181,8 @@ Namespace StandInPhone
                     act = Sub()
                               If InBackground Then
                                   ComeBack()
+                                  ' As on the phone, the page the app left is loaded again when it comes back.
+                                  CType(Frame.Content, FrameworkElement).RaiseLoaded()
                               ElseIf Frame.CanGoBack Then
                                   Frame.GoBack()
                               Else

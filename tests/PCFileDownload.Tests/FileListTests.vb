@@ -77,7 +77,7 @@ Public Class FileListTests
         Using client As New HttpClient()
             Assert.Equal("Report one.docx", client.GetStringAsync(opened).Result)
         End Using
-        Act("back", "tap plan.pdf")
+        Act("back", "tap 文件", "tap plan.pdf")
         Assert.EndsWith("/plan.pdf", Device.Log.Last())
     End Sub
 

@@ -67,7 +67,7 @@ Public Class SavedComputerTests
         StartNew()
         AddComputer("Office", 8080)
         Act("tap Office", "button 固定到实时瓷砖", "back")
-        Act("hold http://127.0.0.1:8080", "pick edit", "type PCName Work", "button cancel")
+        Act("hold Office", "pick edit", "type PCName Work", "button cancel")
         Assert.NotNull(Saved("Office"))
         Act("hold Office", "pick edit", "type PCName Work", "button save")
         Assert.Null(Saved("Office"))

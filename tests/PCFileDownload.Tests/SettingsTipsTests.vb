@@ -59,6 +59,7 @@ Public Class SettingsTipsTests
         Act("back")
         Assert.True(App.ViewModel.IsDataLoaded)
         Assert.StartsWith("== tips", Screen)
+        Assert.Single(Screen.Split(ControlChars.Lf).Where(Function(l) l.Contains("A video tutorial")))
     End Sub
 
 End Class
