@@ -55,7 +55,8 @@ Partial Public Class AddNew
     End Sub
 
     Public Function IsValidUrl(ByVal url As String) As Boolean
-        Dim pattern As String = "http(s)?://([\w-]+\.)+[\w-]+(/[\w- ./?%&=]*)?"
+        ' The whole address must match: four numbers from 0 to 255 and a port from 1 to 65535.
+        Dim pattern As String = "^http(s)?://((25[0-5]|2[0-4]\d|1?\d?\d)\.){3}(25[0-5]|2[0-4]\d|1?\d?\d):(6553[0-5]|655[0-2]\d|65[0-4]\d\d|6[0-4]\d{3}|[1-5]\d{4}|[1-9]\d{0,3})(/[\w- ./?%&=~]*)?$"
         Dim Reg As New Regex(pattern)
         Return Reg.IsMatch(url)
     End Function
@@ -81,7 +82,7 @@ Partial Public Class AddNew
                 If IsoStore.FileExists("UserPC/" + HostName + ".txt") Then
                     'save the user ip in file
                     Try
-                        Using writer As New StreamWriter(IsoStore.OpenFile("UserPC/" + HostName + ".txt", FileMode.Open, FileAccess.Write))
+                        Using writer As New StreamWriter(IsoStore.OpenFile("UserPC/" + HostName + ".txt", FileMode.Create, FileAccess.Write))
                             writer.WriteLine(HostIP)
                         End Using
                     Catch ex As IsolatedStorageException

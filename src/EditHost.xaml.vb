@@ -104,7 +104,8 @@ Partial Public Class EditHost
     End Sub
 
     Public Function IsValidUrl(url As String) As Boolean
-        Return New Regex("http(s)?://([\w-]+\.)+[\w-]+(/[\w- ./?%&=]*)?").IsMatch(url)
+        ' The whole address must match: four numbers from 0 to 255 and a port from 1 to 65535.
+        Return New Regex("^http(s)?://((25[0-5]|2[0-4]\d|1?\d?\d)\.){3}(25[0-5]|2[0-4]\d|1?\d?\d):(6553[0-5]|655[0-2]\d|65[0-4]\d\d|6[0-4]\d{3}|[1-5]\d{4}|[1-9]\d{0,3})(/[\w- ./?%&=~]*)?$").IsMatch(url)
     End Function
 
     Private Sub SaveThisHost(NewHostName As String, NewHostIP As String)
@@ -113,16 +114,9 @@ Partial Public Class EditHost
 
             Using UserPcStore As IsolatedStorageFile = IsolatedStorageFile.GetUserStoreForApplication() 'Saving
 
-                ' If a file already exists under the new name, usually the unchanged name, only it
-                ' is replaced and tiles stay. A new name removes the old name's file and any tile
-                ' pinned for it.
-                If UserPcStore.FileExists("UserPC/" & NewHostName & ".txt") Then
-                    RemoveHost(NewHostName)
-                Else
-                    RemoveHost(HostToEdit)
-                    RemoveTile(HostToEdit)
-                End If
-
+                ' The unchanged name, or one differing only in case on a store that ignores case, is
+                ' the same file: only it is replaced and tiles stay.
+                Dim SameFile As Boolean = String.Compare(NewHostName, HostToEdit, True) = 0 And UserPcStore.FileExists("UserPC/" & NewHostName & ".txt")
 
                 ' Closed at once so the same file can be reopened for writing below.
                 Dim CreateFile As IsolatedStorageFileStream = UserPcStore.CreateFile("UserPC/" & NewHostName & ".txt")
@@ -138,6 +132,13 @@ Partial Public Class EditHost
                             WriteFile.WriteLine(NewHostIP)
 
                         End Using
+
+                        ' Only once the new file holds the address does a new name remove the old
+                        ' name's file and any tile pinned for it.
+                        If Not SameFile Then
+                            RemoveHost(HostToEdit)
+                            RemoveTile(HostToEdit)
+                        End If
 
                     Catch ex As IsolatedStorageException
                         If ex IsNot Nothing Then

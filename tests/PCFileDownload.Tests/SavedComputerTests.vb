@@ -17,6 +17,7 @@ Public Class SavedComputerTests
     Public Sub Adding_saves_nothing_without_a_name_or_with_a_bad_address()
         StartNew()
         AddComputer("", 8080)
+        AddComputer("Office", 99999)
         Act("tap 添加新的...", "type PCName Office", "type Port 8080", "button add")
         Assert.Null(Saved(""))
         Assert.Null(Saved("Office"))
@@ -63,17 +64,24 @@ Public Class SavedComputerTests
     End Sub
 
     <Fact>
-    Public Sub Renaming_drops_the_old_file_and_its_tile_and_cancel_keeps_everything()
+    Public Sub Renaming_drops_the_old_file_and_its_tile_and_cancel_or_a_failed_save_keeps_everything()
         StartNew()
         AddComputer("Office", 8080)
         Act("tap Office", "button 固定到实时瓷砖", "back")
         Act("hold Office", "pick edit", "type PCName Work", "button cancel")
+        Act("hold Office", "pick edit", "type PCName a/b", "button save")
+        Assert.StartsWith("message: Failed to save this host", Messages().Last())
         Assert.NotNull(Saved("Office"))
+        Assert.Contains("LiveTileHandler", Screen)
         Act("hold Office", "pick edit", "type PCName Work", "button save")
         Assert.Null(Saved("Office"))
         Assert.Equal("http://127.0.0.1:8080/~files.lst?recursive", Saved("Work"))
         Assert.DoesNotContain("LiveTileHandler", Screen)
         Assert.NotNull(LineOf("Work"))
+        AddComputer("Home", 8081)
+        Act("hold Work", "pick edit", "type PCName Home", "button save")
+        Assert.Null(Saved("Work"))
+        Assert.Equal("http://127.0.0.1:8080/~files.lst?recursive", Saved("Home"))
     End Sub
 
     <Fact>
