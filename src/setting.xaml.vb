@@ -26,8 +26,10 @@ Partial Public Class settings
 
     Private Sub Add_Click(sender As Object, e As EventArgs)
         ' The text is converted to a number for the comparison, so "75" shows the warning and
-        ' saves nothing.
-        If LimitBox.Text > 50 Then
+        ' saves nothing. Text that is not a number puts 50 back in the box and saves nothing.
+        If Not IsNumeric(LimitBox.Text) Then
+            LimitBox.Text = 50
+        ElseIf LimitBox.Text > 50 Then
             MessageBox.Show("You have set a limit greater than 50, this will significantly affect the performance and it is suggested that you decrease the limit to around 50 or even consider check the 'huge server' check box.", "Limit too high", MessageBoxButton.OK)
             ' The page stays open with 50 in the box, so the user must tap save again.
             LimitBox.Text = 50

@@ -20,13 +20,16 @@ Public Class SettingsTipsTests
     End Sub
 
     <Fact>
-    Public Sub A_limit_over_50_warns_puts_50_back_and_saves_nothing()
+    Public Sub A_limit_over_50_or_not_a_number_puts_50_back_and_saves_nothing()
         StartNew()
         Act("menu settings", "tick ToggleSwitch1", "type LimitBox 51", "button save")
         Assert.StartsWith("message: Limit too high", Messages().Last())
         Assert.Contains("TextBox LimitBox = ""50""", Screen)
         Assert.Equal("50", Setting("FldVwLimit"))
         Assert.StartsWith("== settings", Screen)
+        Act("type LimitBox", "button save")
+        Assert.Contains("TextBox LimitBox = ""50""", Screen)
+        Assert.Equal("50", Setting("FldVwLimit"))
     End Sub
 
     <Fact>
