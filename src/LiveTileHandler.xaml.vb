@@ -42,8 +42,9 @@ Partial Public Class LiveTileHandler
 
     Private Sub PhoneApplicationPage_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         Dim userStoreSettings = IsolatedStorageSettings.ApplicationSettings
-        ' The indexer throws if "PinedHost" was never saved.
-        PinedHost = TryCast(IsolatedStorageSettings.ApplicationSettings("PinedHost"), String)
+        ' The indexer throws if "PinedHost" was never saved or was reset, so it is read only when
+        ' present; without it LoadFileList reports an invalid address.
+        If userStoreSettings.Contains("PinedHost") Then PinedHost = TryCast(IsolatedStorageSettings.ApplicationSettings("PinedHost"), String)
         LoadUserSettings()
     End Sub
 
@@ -74,10 +75,6 @@ Partial Public Class LiveTileHandler
     End Sub
 
     Private Sub LoadFileList()
-        ' Both the full list and the per-kind lists are emptied before each fetch, so a refresh
-        ' doesn't duplicate entries.
-        ListOfAllDocs.Clear()
-        ClearAllFilesList()
         If IsValidUrl(PinedHostIP) Then
             Dim wc = New WebClient()
             ' A fresh WebClient is used on every load, so the completion handler is attached only
@@ -98,6 +95,8 @@ Partial Public Class LiveTileHandler
     'Regular expression to validate a URL
     Public Function IsValidUrl(url As String) As Boolean
         ' The pattern is not anchored, so any string that merely contains an http(s) URL passes.
+        ' A missing address fails.
+        If String.IsNullOrEmpty(url) Then Return False
         Return New Regex("http(s)?://([\w-]+\.)+[\w-]+(/[\w- ./?%&=]*)?").IsMatch(url)
     End Function
 
@@ -107,6 +106,10 @@ Partial Public Class LiveTileHandler
         If e.[Error] IsNot Nothing Then
             MessageBox.Show(e.[Error].Message, "Has the IP address of your PC changed since the last time you use this App?", MessageBoxButton.OK)
         Else
+            ' Both the full list and the per-kind lists are emptied as each list arrives, so a
+            ' refresh, even one made before the last list came, doesn't duplicate entries.
+            ListOfAllDocs.Clear()
+            ClearAllFilesList()
             Using streamResult As Stream = e.Result
                 Using sr As StreamReader = New StreamReader(streamResult)
                     Dim Line As String

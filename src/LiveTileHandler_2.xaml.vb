@@ -55,8 +55,9 @@ Partial Public Class LiveTileHandler_2
 
     Private Sub PhoneApplicationPage_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         Dim settings = IsolatedStorageSettings.ApplicationSettings
-        ' TryCast gives Nothing if the stored value is not a String.
-        PinedHost = TryCast(IsolatedStorageSettings.ApplicationSettings("PinedHost2"), String)
+        ' TryCast gives Nothing if the stored value is not a String. The indexer throws if
+        ' "PinedHost2" was never saved or was reset, so it is read only when present.
+        If settings.Contains("PinedHost2") Then PinedHost = TryCast(IsolatedStorageSettings.ApplicationSettings("PinedHost2"), String)
 
 
         LoadUserSettings()
@@ -92,12 +93,6 @@ Partial Public Class LiveTileHandler_2
     End Sub
 
     Private Sub LoadFileList()
-        ' The lists are cleared before the request so that reloading through refresh or home does
-        ' not add the same files twice.
-        ListOfAllDocs.Clear()
-        'First clear all the doc lists just in case they are loaded already
-        ClearAllFilesList()
-
         If IsValidUrl(PinedHostIP) = True Then
             Dim client = New WebClient()
             AddHandler client.OpenReadCompleted, AddressOf wc_OpenReadCompleted
@@ -132,6 +127,11 @@ Partial Public Class LiveTileHandler_2
             MessageBox.Show(e.Error.Message & vbCrLf, "Please make sure your have entered the correct IP address and Port Number.", MessageBoxButton.OK)
             Exit Sub
         End If
+        ' The lists are cleared as each list arrives, so that reloading through refresh or home,
+        ' even before the last list came, does not add the same files twice.
+        ListOfAllDocs.Clear()
+        'First clear all the doc lists just in case they are loaded already
+        ClearAllFilesList()
         Using response = e.[Result]
             Using sr = New StreamReader(response)
                 ' Each line of the response is one file URL, read until the end of the stream.

@@ -542,6 +542,11 @@ Partial Public Class MainPage
         If Not Timer Is Nothing Then
             Timer.Stop()
         End If
+        ' Emptied again as each list arrives, so a second refresh made before the first list came
+        ' doesn't list the files twice.
+        listViewList.Items.Clear()
+        ListOfAllDocs.Clear()
+        ClearAllFilesList()
 
         Using stream As Stream = e.Result
             Using reader As New StreamReader(stream)

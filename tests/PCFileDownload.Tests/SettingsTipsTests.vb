@@ -33,16 +33,19 @@ Public Class SettingsTipsTests
     End Sub
 
     <Fact>
-    Public Sub Reset_clears_every_setting_and_computer()
+    Public Sub Reset_clears_every_setting_and_computer_and_a_tile_left_pinned_says_so()
         StartNew()
+        AddComputer("Home", 8081)
         AddComputer("Office", 8080, large:=True)
-        Act("tap Office", "menu settings", "tap Reset app")
+        Act("tap Home", "button 3", "back", "tap Office", "menu settings", "tap Reset app")
         Assert.Null(Saved("Office"))
         Assert.Null(Setting("LastHost"))
         Assert.Null(Setting("Office_IsHugeServer"))
         Assert.Contains("message: App has been reset | You can now start all over again", Messages())
         Restart()
         Assert.Null(LineOf("Office"))
+        Act("tile 2")
+        Assert.StartsWith("message: Invalid host IP address", Messages().Last())
     End Sub
 
     <Fact>
