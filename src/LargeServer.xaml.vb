@@ -69,8 +69,12 @@ Partial Public Class LargeServer
                 If Not ListOfDocs Is Nothing Then Populate_ListView(ListOfDocs)
             Else
                 MessageBox.Show("Has the directory been removed from HFS since it was last visited?", "Empty directory", MessageBoxButton.OK)
-                url = rooturl
-                loadwebpage(rooturl)
+                ' The root is reloaded only from another folder, so a root without a listing
+                ' shows the message once.
+                If url <> rooturl Then
+                    url = rooturl
+                    loadwebpage(rooturl)
+                End If
             End If
         End If
     End Sub
@@ -84,8 +88,8 @@ Partial Public Class LargeServer
         Do While True
             Dim aLine As String = myStrReader.ReadLine
             If aLine Is Nothing Then Exit Do
-            ' Lines of 10 characters or fewer are skipped.
-            If aLine.Length > 10 Then
+            ' Lines of 10 characters or fewer, and lines without a link, are skipped.
+            If aLine.Length > 10 And aLine.Contains("<a href") Then
                 '<a href="http://localhost:8080/small/Favourites/" to <a href="17-01-2012 12.png"
                 ProcessALine(aLine)
             End If
@@ -276,6 +280,9 @@ Partial Public Class LargeServer
             If IsValidUrl(url) Then
                 loadwebpage(url)
             End If
+        Else
+            ' At the root there is nothing above; the slash goes back on for Process.
+            url &= "/"
         End If
     End Sub
     Public Function IsValidUrl(ByVal url As String) As Boolean

@@ -59,9 +59,12 @@ Partial Public Class LargeServerTileHandler
                 If ListOfDocs IsNot Nothing Then : Populate_ListView(ListOfDocs) : End If
             Else
                 MessageBox.Show("Has the directory been removed from HFS since it was last visited?", "Empty directory", MessageBoxButton.OK)
-                ' A page without the expected table sends the user back to the root folder.
-                url = rooturl
-                loadwebpage(rooturl)
+                ' A page without the expected table sends the user back to the root folder, unless
+                ' it is the root, which then shows the message once.
+                If url <> rooturl Then
+                    url = rooturl
+                    loadwebpage(rooturl)
+                End If
             End If
         End If
     End Sub
@@ -72,7 +75,8 @@ Partial Public Class LargeServerTileHandler
         While (True)
             Dim line As String = reader.ReadLine()
             If line Is Nothing Then Return
-            If line.Length > 10 Then
+            ' Lines without a link, such as the rest of a table row, are skipped.
+            If line.Length > 10 And line.Contains("<a href") Then
                 ProcessALine(line)
             End If
         End While
@@ -90,8 +94,7 @@ Partial Public Class LargeServerTileHandler
             Dim link As String = aLine.Substring(start, finish - start - 1)
             Process(link)
         Else
-            ' Every line of more than 10 characters that has no link shows this message and
-            ' reloads the root.
+            ' A line with "<a href" but no ">" after it shows this message and reloads the root.
             MessageBox.Show("Has the directory been removed from HFS since it was last visited?", "Empty directory", MessageBoxButton.OK)
             url = rooturl
             loadwebpage(rooturl)
@@ -292,6 +295,9 @@ Partial Public Class LargeServerTileHandler
             If IsValidUrl(url) = True Then
                 loadwebpage(url)
             End If
+        Else
+            ' At the root there is nothing above; the slash goes back on for Process.
+            url &= "/"
         End If
     End Sub
     Public Function IsValidUrl(ByVal url As String) As Boolean

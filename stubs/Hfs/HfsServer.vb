@@ -1,7 +1,8 @@
 ' Stand-in for HFS (the small HTTP file server) on 127.0.0.1, sharing one folder as the app reads it:
 ' /~files.lst?recursive lists every file below the folder as one absolute, URL-encoded address a line;
-' a folder's address gives an HTML page listing its entries, one <a href="name"> a line (folders end
-' with "/"), with the listing starting 163 characters after "<table "; a file's address gives its bytes.
+' a folder's address gives an HTML page listing its entries, one table row over two lines, the first
+' holding its <a href="name"> (folders end with "/"), with the listing starting 163 characters after
+' "<table "; a file's address gives its bytes.
 Imports System.IO
 Imports System.Net
 Imports System.Text
@@ -82,7 +83,7 @@ Public Class HfsServer
                 Dim href As String = Uri.EscapeDataString(entry.TrimEnd("/"c)) & If(entry.EndsWith("/"), "/", "")
                 Dim info As FileSystemInfo = If(entry.EndsWith("/"), New DirectoryInfo(Path.Combine(local, entry)), New FileInfo(Path.Combine(local, entry)))
                 Dim size As String = If(TypeOf info Is FileInfo, CType(info, FileInfo).Length & " B", "folder")
-                page.Append("<tr><td><a href=""" & href & """>" & WebUtility.HtmlEncode(entry) & "</a></td><td>" & size & "</td><td>" & info.LastWriteTime.ToString("dd-MM-yyyy HH:mm") & "</td></tr>" & vbLf)
+                page.Append("<tr><td><a href=""" & href & """>" & WebUtility.HtmlEncode(entry) & "</a></td>" & vbLf & "<td>" & size & "</td><td>" & info.LastWriteTime.ToString("dd-MM-yyyy HH:mm") & "</td></tr>" & vbLf)
             Next
             page.Append("</table>" & vbLf)
         End If

@@ -28,6 +28,9 @@ Public Class LargeServerTests
         Assert.NotNull(LineOf("Report one.docx"))
         Act("tap " & NumberOf("Grid #FF191C8D"), "button refresh")
         Assert.Contains("TextBlock currentdir ""big/""", Screen)
+        Act("button up", "button refresh")
+        Assert.Contains("TextBlock currentdir ""big/""", Screen)
+        Assert.NotNull(LineOf("Report one.docx"))
     End Sub
 
     <Fact>
@@ -41,7 +44,7 @@ Public Class LargeServerTests
     End Sub
 
     <Fact>
-    Public Sub A_folder_page_without_a_listing_sends_it_back_to_the_root()
+    Public Sub A_folder_page_without_a_listing_sends_it_back_to_the_root_and_an_empty_root_says_so_once()
         StartNew()
         Open(Share("Empty/.keep", "a.docx"))
         IO.File.Delete(IO.Path.Combine(SharedFolder, "Empty/.keep"))
@@ -49,6 +52,11 @@ Public Class LargeServerTests
         Assert.StartsWith("message: Empty directory", Messages().Last())
         Assert.Contains("TextBlock currentdir ""big/""", Screen)
         Assert.NotNull(LineOf("a.docx"))
+        IO.Directory.Delete(SharedFolder, True)
+        IO.Directory.CreateDirectory(SharedFolder)
+        Act("button refresh", "back", "hold Big", "pick 固定到开始屏幕", "tile 2")
+        Assert.StartsWith("== LargeServerTileHandler", Screen)
+        Assert.Equal(3, Messages().FindAll(Function(m) m.StartsWith("message: Empty directory")).Count)
     End Sub
 
 End Class

@@ -78,7 +78,8 @@ Public Class TileTests
         Assert.Contains("TextBlock currentdir ""big/docs/""", Screen)
         Act("tap plan.pdf")
         Assert.EndsWith("/Docs/plan.pdf", Device.Log.Last())
-        Act("back", "button up")
+        Act("back", "button up", "button refresh")
+        Assert.Contains("TextBlock currentdir ""big/""", Screen)
         Assert.NotNull(LineOf("a.docx"))
     End Sub
 
