@@ -54,7 +54,7 @@ Partial Public Class AddNew
         IP_3.SelectAll()
     End Sub
 
-    Public Function IsValidUrl(ByVal url As String) As Boolean
+    Public Shared Function IsValidUrl(ByVal url As String) As Boolean
         ' The whole address must match: four numbers from 0 to 255 and a port from 1 to 65535.
         Dim pattern As String = "^http(s)?://((25[0-5]|2[0-4]\d|1?\d?\d)\.){3}(25[0-5]|2[0-4]\d|1?\d?\d):(6553[0-5]|655[0-2]\d|65[0-4]\d\d|6[0-4]\d{3}|[1-5]\d{4}|[1-9]\d{0,3})(/[\w- ./?%&=~]*)?$"
         Dim Reg As New Regex(pattern)

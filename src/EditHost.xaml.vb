@@ -104,8 +104,8 @@ Partial Public Class EditHost
     End Sub
 
     Public Function IsValidUrl(url As String) As Boolean
-        ' The whole address must match: four numbers from 0 to 255 and a port from 1 to 65535.
-        Return New Regex("^http(s)?://((25[0-5]|2[0-4]\d|1?\d?\d)\.){3}(25[0-5]|2[0-4]\d|1?\d?\d):(6553[0-5]|655[0-2]\d|65[0-4]\d\d|6[0-4]\d{3}|[1-5]\d{4}|[1-9]\d{0,3})(/[\w- ./?%&=~]*)?$").IsMatch(url)
+        ' The address is built as AddNew builds it, so AddNew's check serves both.
+        Return AddNew.IsValidUrl(url)
     End Function
 
     Private Sub SaveThisHost(NewHostName As String, NewHostIP As String)
