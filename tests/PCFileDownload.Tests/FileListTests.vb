@@ -2,7 +2,7 @@ Imports System.Net.Http
 Imports StandInPhone
 Imports Xunit
 
-''' <summary>Jobs 6 to 8: downloading a computer's list, opening a file, colour groups.</summary>
+''' <summary>Downloading a computer's list, opening a file, colour groups.</summary>
 Public Class FileListTests
     Inherits PhoneTest
 

@@ -1,7 +1,7 @@
 Imports StandInPhone
 Imports Xunit
 
-''' <summary>Job 9: a large server browsed folder by folder.</summary>
+''' <summary>A large server browsed folder by folder.</summary>
 Public Class LargeServerTests
     Inherits PhoneTest
 

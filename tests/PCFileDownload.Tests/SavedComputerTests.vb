@@ -1,6 +1,6 @@
 Imports Xunit
 
-''' <summary>Jobs 2 to 5: adding, choosing, editing and deleting a computer.</summary>
+''' <summary>Adding, choosing, editing and deleting a computer.</summary>
 Public Class SavedComputerTests
     Inherits PhoneTest
 

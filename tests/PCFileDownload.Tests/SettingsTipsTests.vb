@@ -1,7 +1,7 @@
 Imports StandInPhone
 Imports Xunit
 
-''' <summary>Jobs 13 to 15: settings, tips and coming back to the app.</summary>
+''' <summary>Settings, tips and coming back to the app.</summary>
 Public Class SettingsTipsTests
     Inherits PhoneTest
 

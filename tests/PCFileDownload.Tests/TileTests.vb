@@ -1,7 +1,7 @@
 Imports StandInPhone
 Imports Xunit
 
-''' <summary>Jobs 10 to 12: pinning computers to the start screen and opening their tiles.</summary>
+''' <summary>Pinning computers to the start screen and opening their tiles.</summary>
 Public Class TileTests
     Inherits PhoneTest
 
