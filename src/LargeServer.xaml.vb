@@ -36,8 +36,8 @@ Partial Public Class LargeServer
         loadwebpage(rooturl)
     End Sub
     Private Sub loadsettings()
-        Dim volumecontext As IsolatedStorageSettings = IsolatedStorageSettings.ApplicationSettings
-        If volumecontext.Contains("HugeServer") Then
+        Dim appSettings As IsolatedStorageSettings = IsolatedStorageSettings.ApplicationSettings
+        If appSettings.Contains("HugeServer") Then
             HostName = TryCast(IsolatedStorageSettings.ApplicationSettings("HugeServer"), String)
             Me.GetHostURL(HostName)
         Else
@@ -296,13 +296,13 @@ Partial Public Class LargeServer
     End Sub
     Private Sub GetHostURL(ByVal HostName As String)
         '' Get the user's local folder.
-        Using IsolatedStorageFile As IsolatedStorageFile = IsolatedStorageFile.GetUserStoreForApplication()
+        Using isoStore As IsolatedStorageFile = IsolatedStorageFile.GetUserStoreForApplication()
             ' Data is stored in the special isolated storage, in a folder 
             ' called "UserPC".
-            If IsolatedStorageFile.FileExists("UserPC/" + HostName + ".txt") Then
+            If isoStore.FileExists("UserPC/" + HostName + ".txt") Then
                 Try
                     ' Read the data.
-                    Using InputStream As New StreamReader(IsolatedStorageFile.OpenFile("UserPC/" & HostName & ".txt", FileMode.Open, FileAccess.Read))
+                    Using InputStream As New StreamReader(isoStore.OpenFile("UserPC/" & HostName & ".txt", FileMode.Open, FileAccess.Read))
                         ' Only the first line of the file holds the root address.
                         rooturl = InputStream.ReadLine
                         '' The URL saved in the text file is "~files.lst?recursive" appended. "~files.lst?recursive returns a listing of files in xml" form. We don't want this.

@@ -48,14 +48,14 @@ Partial Public Class LargeServerTileHandler
         Else
             ' Shows the path with the root address replaced by the saved host name.
             currentdir.Text = url.Replace(rooturl, HostName & "/").ToLowerInvariant
-            Dim srt = e.Result
+            Dim source = e.Result
             ' If "<table " is missing, IndexOf gives -1 and start is 162. The start > 163 check
             ' then rejects the page, and it also rejects a table at index 0.
-            Dim start = srt.IndexOf("<table ") + 163
-            Dim finish = srt.IndexOf("</table>")
+            Dim start = source.IndexOf("<table ") + 163
+            Dim finish = source.IndexOf("</table>")
             If start > 163 And finish > start Then
-                srt = srt.Substring(start, finish - start)
-                ProcessSource(srt)
+                source = source.Substring(start, finish - start)
+                ProcessSource(source)
                 If ListOfDocs IsNot Nothing Then : Populate_ListView(ListOfDocs) : End If
             Else
                 MessageBox.Show("Has the directory been removed from HFS since it was last visited?", "Empty directory", MessageBoxButton.OK)
@@ -122,30 +122,30 @@ Partial Public Class LargeServerTileHandler
         Dim decoded As String
         decoded = HttpUtility.UrlDecode(Line)
 
-        Dim folder As New DocTile
+        Dim newDoc As New DocTile
         If decoded.EndsWith("/") Then
-            folder.Title = decoded.TrimEnd("/"c)
-            folder.Type = "folder"
+            newDoc.Title = decoded.TrimEnd("/"c)
+            newDoc.Type = "folder"
         Else
             ' Requiring > 0 means a name that starts with its only dot, such as ".profile",
             ' becomes unknowntype with the whole name as its title. For "report.final.pdf", the
             ' title is "report.final" and the type is "pdf".
             If decoded.LastIndexOf(".") > 0 Then
-                folder.Title = decoded.Substring(0, decoded.LastIndexOf("."))
-                folder.Type = decoded.Substring(decoded.LastIndexOf(".") + 1)
+                newDoc.Title = decoded.Substring(0, decoded.LastIndexOf("."))
+                newDoc.Type = decoded.Substring(decoded.LastIndexOf(".") + 1)
 
             Else
 
-                folder.Title = decoded
+                newDoc.Title = decoded
 
-                folder.Type = "unknowntype"
+                newDoc.Type = "unknowntype"
             End If
         End If
 
         ' The still-encoded link is appended to the current folder url, so url must end with "/"
         ' here.
-        folder.url = New Uri(url & Line, UriKind.Absolute)
-        ListOfDocs.Add(folder)
+        newDoc.url = New Uri(url & Line, UriKind.Absolute)
+        ListOfDocs.Add(newDoc)
 
     End Sub
     Private Sub Populate_ListView(ByVal ListOfDocsToDisplay As List(Of DocTile))
@@ -196,11 +196,11 @@ Partial Public Class LargeServerTileHandler
 
         containerForIcon.Margin = New Thickness(5, 10, 15, 10)
         If FileType.ToLowerInvariant = "folder" Then
-            Dim FileTypeIcon As SolidColorBrush = New SolidColorBrush(Colors.Orange)
+            Dim IconColour As SolidColorBrush = New SolidColorBrush(Colors.Orange)
             ' The outer grid gets a solid orange brush and the picture goes on a child grid. The
             ' tap handler casts every icon's Background to SolidColorBrush, so this split is
             ' needed.
-            containerForIcon.Background = FileTypeIcon
+            containerForIcon.Background = IconColour
             Dim ImageBrushForFileTypeIcon As New ImageBrush
             ImageBrushForFileTypeIcon.ImageSource = New BitmapImage(New Uri("Images/appbar.folder.rest.png", UriKind.Relative))
             ImageBrushForFileTypeIcon.Stretch = Stretch.None
@@ -208,29 +208,29 @@ Partial Public Class LargeServerTileHandler
             containerforicon2.Background = ImageBrushForFileTypeIcon
             containerForIcon.Children.Add(containerforicon2)
         Else
-            Dim FileTypeIcon As New SolidColorBrush
+            Dim IconColour As New SolidColorBrush
             Select Case FileType.ToLowerInvariant
                 Case "docx", "doc", "txt"
-                    FileTypeIcon = New SolidColorBrush(Color.FromArgb(&HFF, &H19, &H1C, &H8D))
+                    IconColour = New SolidColorBrush(Color.FromArgb(&HFF, &H19, &H1C, &H8D))
 
                 Case "ppt", "pptx"
-                    FileTypeIcon = New SolidColorBrush(Color.FromArgb(&HFF, &HF8, &H4D, &H21))
+                    IconColour = New SolidColorBrush(Color.FromArgb(&HFF, &HF8, &H4D, &H21))
                 Case "xls", "xlsx"
-                    FileTypeIcon = New SolidColorBrush(Color.FromArgb(&HFF, &H31, &H83, &H21))
+                    IconColour = New SolidColorBrush(Color.FromArgb(&HFF, &H31, &H83, &H21))
                 Case "pdf"
-                    FileTypeIcon = New SolidColorBrush(Color.FromArgb(&HFF, &HE3, &H1E, &H27))
+                    IconColour = New SolidColorBrush(Color.FromArgb(&HFF, &HE3, &H1E, &H27))
                 Case "png", "jpg", "jpeg", "bmp", "tif", "tiff", "gif"
-                    FileTypeIcon = New SolidColorBrush(Colors.Magenta)
+                    IconColour = New SolidColorBrush(Colors.Magenta)
                 Case "mp3", "mp4", "wmv", "wma", "wav"
-                    FileTypeIcon = New SolidColorBrush(Colors.Purple)
+                    IconColour = New SolidColorBrush(Colors.Purple)
                 Case "folder"
-                    FileTypeIcon = New SolidColorBrush(Colors.Orange)
+                    IconColour = New SolidColorBrush(Colors.Orange)
                 Case Else
                     ' All unlisted types share the accent brush, so they are highlighted together
                     ' as one group.
-                    FileTypeIcon = Application.Current.Resources("PhoneAccentBrush")
+                    IconColour = Application.Current.Resources("PhoneAccentBrush")
             End Select
-            containerForIcon.Background = FileTypeIcon
+            containerForIcon.Background = IconColour
         End If
 
         Return containerForIcon
@@ -249,9 +249,9 @@ Partial Public Class LargeServerTileHandler
             filetypeplusfilename = CType(listViewList.Items(i), StackPanel)
             Dim containerforicon As New Grid
             containerforicon = CType(filetypeplusfilename.Children(0), Grid)
-            Dim sls As New SolidColorBrush
-            sls = CType(containerforicon.Background, SolidColorBrush)
-            If sls.Color.ToString = colorofelement Then
+            Dim CurrentColour As New SolidColorBrush
+            CurrentColour = CType(containerforicon.Background, SolidColorBrush)
+            If CurrentColour.Color.ToString = colorofelement Then
                 containerforicon.Margin = New Thickness(5, 10, 15, 10)
                 Continue For
             End If

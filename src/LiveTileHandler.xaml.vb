@@ -127,20 +127,20 @@ Partial Public Class LiveTileHandler
             If NumberOfFiles < FldVwLimit Then
                 Populate_TileView(ListOfAllDocs)
             Else
-                Populate_FolerTiles()
+                Populate_FolderTiles()
             End If
         End If
     End Sub
 
     'Why? People would normally browse pics or media files according to folders, not to mix everything into one base: videos with docs..
     'Rather, they would separate their stuff into different folders? E.g. don't mix doc and videos together...?
-    Private Sub Populate_FolerTiles()
+    Private Sub Populate_FolderTiles()
         TileListBox.Items.Clear()
 
         ' These titles, the brushes and the counts are matched by index and must stay in the same
         ' order. The titles are also the icon file names under /FileTypeIcons/ and the keys
         ' checked in FolderHub_Click.
-        Dim FolerTitles As List(Of String) = New List(Of String) From {"Word", "Excel", "PPT", "PDF", "Images", "Media", "Others"}
+        Dim FolderTitles As List(Of String) = New List(Of String) From {"Word", "Excel", "PPT", "PDF", "Images", "Media", "Others"}
         'Colours is now my own design - follows Windows Phone UI design method: http://design.windowsphone.com/en-US/colors
         Dim SolidColorBrushes As List(Of SolidColorBrush) = New List(Of SolidColorBrush) From {New SolidColorBrush(Color.FromArgb(255, 25, 28, 141)),  'MS Word PCie FileExtension
                                                                                                   New SolidColorBrush(Color.FromArgb(255, 49, 131, 33)),  'MS Excel PCie FileExtension
@@ -153,12 +153,12 @@ Partial Public Class LiveTileHandler
             PDFDocList.Count, ImagesDocList.Count, MediaDocList.Count, OtherDocList.Count}
 
 
-        For Index = 0 To FolerTitles.Count - 1
+        For Index = 0 To FolderTitles.Count - 1
             Dim HubFolderTile = New HubTile()
-            HubFolderTile.Title = FolerTitles(Index)
+            HubFolderTile.Title = FolderTitles(Index)
             ' For example, "Tap this tile to see all your 3 Word documents."
-            HubFolderTile.Message = "Tap this tile to see all your " & NumberOfFilesInFolder(Index) & " " & FolerTitles(Index) & " documents."
-            HubFolderTile.Source = New BitmapImage(New Uri("/FileTypeIcons/" & FolerTitles(Index) & ".png", UriKind.Relative))
+            HubFolderTile.Message = "Tap this tile to see all your " & NumberOfFilesInFolder(Index) & " " & FolderTitles(Index) & " documents."
+            HubFolderTile.Source = New BitmapImage(New Uri("/FileTypeIcons/" & FolderTitles(Index) & ".png", UriKind.Relative))
             HubFolderTile.Background = SolidColorBrushes(Index)
             AddHandler HubFolderTile.Tap, AddressOf FolderHub_Click
             TileListBox.Items.Add(HubFolderTile)
@@ -192,16 +192,16 @@ Partial Public Class LiveTileHandler
     End Sub
 
     Private Sub Process(Line As String)
-        Dim QueryString As String = HttpUtility.UrlDecode(Line.Substring(Line.LastIndexOf("/") + 1))
+        Dim DocName As String = HttpUtility.UrlDecode(Line.Substring(Line.LastIndexOf("/") + 1))
         Dim DocFile As DocTile = New DocTile()
         ' The check is > 0, not >= 0, so a name whose only dot is the first character (".profile")
         ' keeps the whole name as title, with type "unknowntype". "a.tar.gz" gives title "a.tar"
         ' and type "gz". A trailing dot gives an empty type, which falls to Others.
-        If QueryString.LastIndexOf(".") > 0 Then
-            DocFile.Title = QueryString.Substring(0, QueryString.LastIndexOf("."))
-            DocFile.Type = QueryString.Substring(QueryString.LastIndexOf(".") + 1)
+        If DocName.LastIndexOf(".") > 0 Then
+            DocFile.Title = DocName.Substring(0, DocName.LastIndexOf("."))
+            DocFile.Type = DocName.Substring(DocName.LastIndexOf(".") + 1)
         Else
-            DocFile.Title = QueryString
+            DocFile.Title = DocName
             DocFile.Type = "unknowntype"
         End If
         ' Each line must be an absolute URI, or the Uri constructor throws.

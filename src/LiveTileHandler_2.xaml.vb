@@ -157,13 +157,13 @@ Partial Public Class LiveTileHandler_2
         If NumberOfFiles < FldVwLimit Then
             Populate_TileView(ListOfAllDocs)
         Else
-            Populate_FolerTiles()
+            Populate_FolderTiles()
         End If
 
 
     End Sub
 
-    Private Sub Populate_FolerTiles()
+    Private Sub Populate_FolderTiles()
         'Clear all the items in the tile listbox
         TileListBox.Items.Clear()
 
@@ -225,7 +225,7 @@ Partial Public Class LiveTileHandler_2
     Private Sub FolderHub_Click(ByVal sender As Object, ByVal e As System.Windows.Input.GestureEventArgs)
         'when the tile is clicked, create a tile object so later I can grab the title of the tile to display the correct elements
         Dim TappedTile = New HubTile()
-        ' The sender is the HubTile the handler was attached to in Populate_FolerTiles, and its
+        ' The sender is the HubTile the handler was attached to in Populate_FolderTiles, and its
         ' title picks which type list to show.
         TappedTile = CType(sender, HubTile)
         Dim TappedTileTitle As String = TappedTile.Title

@@ -492,8 +492,8 @@ Partial Public Class MainPage
     Private Sub RemoveTheLastTile()
         ' Reached only when both host tiles exist, so the list holds secondary tiles and Last is
         ' one of them.
-        Dim Lastile = ShellTile.ActiveTiles.Last()
-        Lastile.Delete()
+        Dim LastTile = ShellTile.ActiveTiles.Last()
+        LastTile.Delete()
     End Sub
 
     Private Sub DeleteAHost(ByVal SelectedHostName As String)
@@ -568,11 +568,11 @@ Partial Public Class MainPage
             Populate_TileView(ListOfAllDocs)
             Populate_ListView(ListOfAllDocs)
         Else
-            Populate_FolerTiles()
+            Populate_FolderTiles()
         End If
 
     End Sub
-    Private Sub Populate_FolerTiles()
+    Private Sub Populate_FolderTiles()
         Dim DocTypeList As New List(Of String)
         Dim TitleContent As List(Of String)
         With DocTypeList
@@ -635,7 +635,7 @@ Partial Public Class MainPage
         Dim ThisHubTile As New HubTile()
         ThisHubTile = CType(sender, HubTile)
         Dim FolderName As String = ThisHubTile.Title
-        ' Titles come from Populate_FolerTiles. The Case Else branch is reached only if the two
+        ' Titles come from Populate_FolderTiles. The Case Else branch is reached only if the two
         ' sets of names drift apart.
         Select Case FolderName
             Case "Word"

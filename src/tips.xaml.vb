@@ -32,10 +32,10 @@ Partial Public Class tips
         mystack.Children.Add(myScrollViewer)
 
         ' It is added after the ScrollViewer, so it sits under the text.
-        Dim PalyVideo As New Button
-        PalyVideo.Content = "A video tutorial"
-        AddHandler PalyVideo.Click, AddressOf PalyVideo_Click
-        mystack.Children.Add(PalyVideo)
+        Dim PlayVideo As New Button
+        PlayVideo.Content = "A video tutorial"
+        AddHandler PlayVideo.Click, AddressOf PlayVideo_Click
+        mystack.Children.Add(PlayVideo)
 
         ' Loaded fires again when the user comes back from the tutorial, so the earlier copy goes.
         ContentPanel.Children.Clear()
@@ -52,7 +52,7 @@ Partial Public Class tips
 
     End Sub
 
-    Private Sub PalyVideo_Click(sender As Object, e As RoutedEventArgs)
+    Private Sub PlayVideo_Click(sender As Object, e As RoutedEventArgs)
         ' This opens the phone's browser outside the app, and the app goes to the background.
         Dim WebBrowserTask1 As New WebBrowserTask()
         WebBrowserTask1.Uri = New Uri("http://video.example/tutorial", UriKind.Absolute)
