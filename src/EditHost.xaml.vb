@@ -59,8 +59,7 @@ Partial Public Class EditHost
         Dim AllBoxes() As TextBox = {IP_1, IP_2, IP_3, IP_4, Port}
 
         For i = 3 To 7
-            Dim CurrentTextBox As New TextBox
-            CurrentTextBox = AllBoxes.GetValue(i - 3)
+            Dim CurrentTextBox As TextBox = AllBoxes.GetValue(i - 3)
             CurrentTextBox.Text = HostIPList.GetValue(i)
         Next
 

@@ -154,8 +154,7 @@ Partial Public Class LargeServer
     Private Sub Populate_ListView(ByVal ListOfDocsToDisplay As List(Of DocTile))
         listViewList.Items.Clear()
         For x As Integer = 0 To ListOfDocsToDisplay.Count - 1
-            Dim NewDoc As New DocTile
-            NewDoc = ListOfDocsToDisplay(x)
+            Dim NewDoc As DocTile = ListOfDocsToDisplay(x)
             Dim TextBlock As New TextBlock()
             Dim TextName As String
 
@@ -206,7 +205,7 @@ Partial Public Class LargeServer
             frontimage.Background = newimage
             FileTypeicon.Children.Add(frontimage)
         Else
-            Dim thecolourname As New SolidColorBrush
+            Dim thecolourname As SolidColorBrush
             Select Case thefiletype
                 Case "docx", "doc", "txt"
                     thecolourname = New SolidColorBrush(Color.FromArgb(255, 25, 28, 141))
@@ -237,12 +236,9 @@ Partial Public Class LargeServer
         Dim clickedBackground As SolidColorBrush = CType(clicked.Background, SolidColorBrush)
         Dim clickedColourString As String = clickedBackground.Color.ToString
         For r As Integer = 0 To listViewList.Items.Count - 1
-            Dim CurrentListItem As New StackPanel
-            CurrentListItem = CType(listViewList.Items(r), StackPanel)
-            Dim CurrentListObject As New Grid
-            CurrentListObject = CType(CurrentListItem.Children(0), Grid)
-            Dim CurrentColour As New SolidColorBrush
-            CurrentColour = CType(CurrentListObject.Background, SolidColorBrush)
+            Dim CurrentListItem As StackPanel = CType(listViewList.Items(r), StackPanel)
+            Dim CurrentListObject As Grid = CType(CurrentListItem.Children(0), Grid)
+            Dim CurrentColour As SolidColorBrush = CType(CurrentListObject.Background, SolidColorBrush)
             ' Colours are compared as strings, so all types that share a colour are grouped
             ' together. Matching icons keep a left margin of 5 and all others shift to 35.
             If CurrentColour.Color.ToString <> clickedColourString Then

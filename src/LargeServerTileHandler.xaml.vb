@@ -153,8 +153,7 @@ Partial Public Class LargeServerTileHandler
         Dim FileTypeAndFileName As StackPanel
 
         For i As Integer = 0 To ListOfDocsToDisplay.Count - 1
-            Dim current As New DocTile
-            current = ListOfDocsToDisplay.Item(i)
+            Dim current As DocTile = ListOfDocsToDisplay.Item(i)
             Dim newtextblock As New TextBlock
             Dim dir_txt As String
             If current.Type <> "folder" Then
@@ -208,7 +207,7 @@ Partial Public Class LargeServerTileHandler
             containerforicon2.Background = ImageBrushForFileTypeIcon
             containerForIcon.Children.Add(containerforicon2)
         Else
-            Dim IconColour As New SolidColorBrush
+            Dim IconColour As SolidColorBrush
             Select Case FileType.ToLowerInvariant
                 Case "docx", "doc", "txt"
                     IconColour = New SolidColorBrush(Color.FromArgb(&HFF, &H19, &H1C, &H8D))
@@ -245,12 +244,9 @@ Partial Public Class LargeServerTileHandler
         Dim IconColor As SolidColorBrush = CType(TappedIcon.Background, SolidColorBrush)
         Dim colorofelement As String = IconColor.Color.ToString
         For i As Integer = 0 To listViewList.Items.Count - 1
-            Dim filetypeplusfilename As New StackPanel
-            filetypeplusfilename = CType(listViewList.Items(i), StackPanel)
-            Dim containerforicon As New Grid
-            containerforicon = CType(filetypeplusfilename.Children(0), Grid)
-            Dim CurrentColour As New SolidColorBrush
-            CurrentColour = CType(containerforicon.Background, SolidColorBrush)
+            Dim filetypeplusfilename As StackPanel = CType(listViewList.Items(i), StackPanel)
+            Dim containerforicon As Grid = CType(filetypeplusfilename.Children(0), Grid)
+            Dim CurrentColour As SolidColorBrush = CType(containerforicon.Background, SolidColorBrush)
             If CurrentColour.Color.ToString = colorofelement Then
                 containerforicon.Margin = New Thickness(5, 10, 15, 10)
                 Continue For

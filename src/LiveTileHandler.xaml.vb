@@ -166,9 +166,8 @@ Partial Public Class LiveTileHandler
     End Sub
 
     Private Sub FolderHub_Click(sender As Object, e As System.Windows.Input.GestureEventArgs)
-        Dim iHub = New HubTile()
         ' Only folder HubTiles are wired to this handler, so the cast holds.
-        iHub = CType(sender, HubTile)
+        Dim iHub As HubTile = CType(sender, HubTile)
         Dim TappedHubTitle As String = iHub.Title
 
         Select Case TappedHubTitle
@@ -238,7 +237,6 @@ Partial Public Class LiveTileHandler
         Dim DocTitle As TextBlock
 
         For Index = 0 To ListOfDocsToDisplay.Count - 1
-            DocFile = New DocTile()
             DocFile = ListOfDocsToDisplay(Index)
             Dim Tile As Grid = New Grid()
 

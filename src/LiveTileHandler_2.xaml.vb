@@ -224,10 +224,9 @@ Partial Public Class LiveTileHandler_2
 
     Private Sub FolderHub_Click(ByVal sender As Object, ByVal e As System.Windows.Input.GestureEventArgs)
         'when the tile is clicked, create a tile object so later I can grab the title of the tile to display the correct elements
-        Dim TappedTile = New HubTile()
         ' The sender is the HubTile the handler was attached to in Populate_FolderTiles, and its
         ' title picks which type list to show.
-        TappedTile = CType(sender, HubTile)
+        Dim TappedTile As HubTile = CType(sender, HubTile)
         Dim TappedTileTitle As String = TappedTile.Title
         Select Case TappedTileTitle
             Case "Word"
@@ -297,8 +296,7 @@ Partial Public Class LiveTileHandler_2
         TileListBox.Items.Clear()
         AddHubTile()
         For i = 0 To ListOfDocsToDisplay.Count - 1
-            Dim DocToDisplay As New DocTile
-            DocToDisplay = ListOfDocsToDisplay.Item(i)
+            Dim DocToDisplay As DocTile = ListOfDocsToDisplay.Item(i)
 
             Dim innerGrid As New Grid()
             Dim TextMain As New TextBlock()

@@ -158,7 +158,7 @@ Partial Public Class MainPage
         End If
     End Sub
     Private Sub SelectThis(LastHostName As String)
-        Dim hostPC As New TextBlock
+        Dim hostPC As TextBlock
         ' Runs from 1 to Count - 2 to skip the header and the trailing add-new row. With no match
         ' the selection is left unchanged; with duplicate names the last match wins.
         For X As Int32 = 1 To (locations.Items.Count - 2)
@@ -188,8 +188,7 @@ Partial Public Class MainPage
         Me.NavigationService.Navigate(New Uri("/AddNew.xaml", UriKind.Relative))
     End Sub
     Private Sub Locations_Tap(sender As Object, e As Input.GestureEventArgs)
-        Dim ThisTextBlock As New TextBlock
-        ThisTextBlock = CType(sender, TextBlock)
+        Dim ThisTextBlock As TextBlock = CType(sender, TextBlock)
         HighLightThis(ThisTextBlock)
         ShowTheIP(ThisTextBlock)
     End Sub
@@ -220,7 +219,7 @@ Partial Public Class MainPage
     End Sub
     Private Sub ChangeOtherLocationColor(ByVal ThisBlockIndex As Int32)
         Dim X As Int32
-        Dim OtherLocationBlock As New TextBlock
+        Dim OtherLocationBlock As TextBlock
         For X = 1 To locations.Items.Count - 2
             ' Leaves the given row's colour alone and turns every other host row black.
             If X <> ThisBlockIndex Then
@@ -231,7 +230,7 @@ Partial Public Class MainPage
     End Sub
     Private Sub ShowOtherLocationHostName(ByVal ThisBlockIndex As Int32)
         Dim X As Int32
-        Dim OtherLocationBlock As New TextBlock
+        Dim OtherLocationBlock As TextBlock
         For X = 1 To locations.Items.Count - 2
             If X <> ThisBlockIndex Then
                 OtherLocationBlock = CType(locations.Items.Item(X), TextBlock)
@@ -313,8 +312,7 @@ Partial Public Class MainPage
         End If
     End Sub
     Private Sub Locations_Hold(sender As Object, e As Input.GestureEventArgs)
-        Dim ThisTextBlock As New TextBlock
-        ThisTextBlock = CType(sender, TextBlock)
+        Dim ThisTextBlock As TextBlock = CType(sender, TextBlock)
         ' Selecting the held row makes the context menu handlers, which read
         ' locations.SelectedIndex, act on this host.
         Me.locations.SelectedItem = ThisTextBlock
@@ -322,8 +320,7 @@ Partial Public Class MainPage
     Private Sub locations_SelectionChanged(sender As System.Object, e As System.Windows.Controls.SelectionChangedEventArgs) Handles locations.SelectionChanged
         ' Ignores the header at index 0 and the add-new row at the last index.
         If locations.SelectedIndex <> (locations.Items.Count - 1) And locations.SelectedIndex <> 0 Then
-            Dim ThisTextBlock As New TextBlock
-            ThisTextBlock = CType(locations.SelectedItem, TextBlock)
+            Dim ThisTextBlock As TextBlock = CType(locations.SelectedItem, TextBlock)
             Dim HostName As String = ThisTextBlock.Text
             Dim SelectedIndex As Int32 = locations.SelectedIndex
             HighLightThis(ThisTextBlock)
@@ -573,9 +570,8 @@ Partial Public Class MainPage
 
     End Sub
     Private Sub Populate_FolderTiles()
-        Dim DocTypeList As New List(Of String)
-        Dim TitleContent As List(Of String)
-        With DocTypeList
+        Dim TitleContent As New List(Of String)
+        With TitleContent
             .Add("Word")
             .Add("Excel")
             .Add("PPT")
@@ -584,7 +580,6 @@ Partial Public Class MainPage
             .Add("Media")
             .Add("Others")
         End With
-        TitleContent = DocTypeList
         Dim LiveCount As New List(Of Int32)
         Dim BackgroundColor As New List(Of SolidColorBrush)
         With BackgroundColor
@@ -632,8 +627,7 @@ Partial Public Class MainPage
 
     End Sub
     Private Sub FolderHub_Click(ByVal sender As Object, ByVal e As Input.GestureEventArgs)
-        Dim ThisHubTile As New HubTile()
-        ThisHubTile = CType(sender, HubTile)
+        Dim ThisHubTile As HubTile = CType(sender, HubTile)
         Dim FolderName As String = ThisHubTile.Title
         ' Titles come from Populate_FolderTiles. The Case Else branch is reached only if the two
         ' sets of names drift apart.
@@ -710,8 +704,7 @@ Partial Public Class MainPage
         AddHubTile()
 
         For Y As Int32 = 0 To ListOfDocsToDisplay.Count - 1
-            Dim ThisDoc As New DocTile
-            ThisDoc = ListOfDocsToDisplay.Item(Y)
+            Dim ThisDoc As DocTile = ListOfDocsToDisplay.Item(Y)
             Dim ItemContainer As New Grid
             Dim NameEle As New TextBlock
             Dim TypeEle As New TextBlock
@@ -764,8 +757,7 @@ Partial Public Class MainPage
         ' Rows are only appended here. listViewList is cleared only by InitialiseUI and
         ' refresh_Click.
         For X As Int32 = 0 To ListOfDocsToDisplay.Count - 1
-            Dim ThisDoc As New DocTile
-            ThisDoc = ListOfDocsToDisplay.Item(X)
+            Dim ThisDoc As DocTile = ListOfDocsToDisplay.Item(X)
             Dim DisplayText As String = ThisDoc.Title & "." & ThisDoc.Type
             Dim FileNameContainer As New TextBlock
             FileNameContainer.Text = DisplayText
@@ -790,7 +782,7 @@ Partial Public Class MainPage
     ''' equal colours, and all unrecognised types share the phone accent colour.
     ''' </summary>
     Private Function GetFileTypeIcon(ByVal FileType As String) As Rectangle
-        Dim ThemeColor As New SolidColorBrush
+        Dim ThemeColor As SolidColorBrush
         Select Case (FileType.ToLowerInvariant)
             Case "docx", "doc", "txt"
                 ThemeColor = New SolidColorBrush(Color.FromArgb(255, 25, 28, 141))
@@ -964,12 +956,9 @@ Partial Public Class MainPage
             ' e.g. "#FF191C8D" for the Word blue.
             Dim ColorToCompare As String = TappedColor.ToString
             For X As Int32 = 0 To listViewList.Items.Count - 1
-                Dim DocItem As New StackPanel
-                DocItem = CType(listViewList.Items(X), StackPanel)
-                Dim rectEle As New Rectangle
-                rectEle = CType(DocItem.Children.Item(0), Windows.Shapes.Rectangle)
-                Dim eleColor As New SolidColorBrush
-                eleColor = CType(rectEle.Fill, SolidColorBrush)
+                Dim DocItem As StackPanel = CType(listViewList.Items(X), StackPanel)
+                Dim rectEle As Rectangle = CType(DocItem.Children.Item(0), Windows.Shapes.Rectangle)
+                Dim eleColor As SolidColorBrush = CType(rectEle.Fill, SolidColorBrush)
                 ' Rows of the tapped colour keep a 5 px left margin and all others move to 35 px.
                 ' The tapped type stands out without reordering the list.
                 Select Case eleColor.Color.ToString
