@@ -754,8 +754,8 @@ Partial Public Class MainPage
 
     End Sub
     Private Sub Populate_ListView(ByVal ListOfDocsToDisplay As List(Of DocTile))
-        ' Rows are only appended here. listViewList is cleared only by InitialiseUI and
-        ' refresh_Click.
+        ' Rows are only appended here. listViewList is cleared by InitialiseUI, refresh_Click and
+        ' wc_OpenReadCompleted.
         For X As Int32 = 0 To ListOfDocsToDisplay.Count - 1
             Dim ThisDoc As DocTile = ListOfDocsToDisplay.Item(X)
             Dim DisplayText As String = ThisDoc.Title & "." & ThisDoc.Type
